@@ -3,9 +3,10 @@ Public Class PageTests
 
     Const Url As String = "http://127.0.0.1:8406/add.aspx"
     Shared ReadOnly WebConfig As String = IO.Path.Combine(AppContext.BaseDirectory, "../../../../src/web.config")
+    Shared ReadOnly ConnectionString As String = XDocument.Load(WebConfig).Descendants("add").First(Function(a) a.@name = "Database").@connectionString
 
     Shared Function Sql(query As String, ParamArray values() As Object) As Object
-        Using conn As New MySqlConnection(XDocument.Load(WebConfig).Descendants("add").First(Function(a) a.@name = "Database").@connectionString)
+        Using conn As New MySqlConnection(ConnectionString)
             conn.Open()
             Dim cmd As New MySqlCommand(query, conn)
             For i As Integer = 0 To values.Length - 1
